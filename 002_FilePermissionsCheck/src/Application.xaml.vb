@@ -8,7 +8,7 @@ Class Application
     ''' dismissed.
     ''' </summary>
     Private Sub Application_DispatcherUnhandledException(ByVal sender As Object, ByVal e As System.Windows.Threading.DispatcherUnhandledExceptionEventArgs) Handles Me.DispatcherUnhandledException
-        Windows.MessageBox.Show("Unexpected fatal error: " + e.Exception.ToString, "Unexpected Error", MessageBoxButton.OK, MessageBoxImage.Error)
+        MessageBox.Show("Unexpected fatal error: " + e.Exception.ToString, "Unexpected Error", MessageBoxButton.OK, MessageBoxImage.Error)
         Log.WriteDebugEntry("Unhandled exception: " + e.Exception.ToString)
     End Sub
 

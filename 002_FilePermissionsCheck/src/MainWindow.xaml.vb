@@ -511,7 +511,7 @@ Public Class MainWindow
 
     Private Sub CheckForUpdates()
         Try
-            Dim UpdateMan As New Prinovan.Updater.UpdateManager("File Permissions Check", My.Application.Info.Version, "http://www.examplevendor-uk.example/Software/FilePermissions/LatestVersionV2.xml", "http://www.examplevendor-uk.example/Software/FilePermissions/FilePermissionsCheckInstaller.zip")
+            Dim UpdateMan As New Prinovan.Updater.UpdateManager(AppInfo.PRODUCT_NAME, My.Application.Info.Version, AppInfo.LATEST_VERSION_URL, AppInfo.DOWNLOAD_URL)
             UpdateMan.CheckForUpdatesWithProgressWindow(True)
         Catch ex As Exception
             MessageBox.Show("Error checking for updates: " & ex.Message & vbNewLine & vbNewLine & "If you access the internet through a proxy server, click the Configure Proxy Settings button and enter the required details there", "Error Checking For Updates", MessageBoxButton.OK, MessageBoxImage.Error)

@@ -62,7 +62,7 @@ Public Class ManageDirectoriesDialog
             ' OrElse stops at the first failed test, so CInt only sees text that passed IsNumeric.
             ' CInt rounds halves to even, e.g. "2.5" gives 2 and "3.5" gives 4; a number beyond
             ' Integer range throws and is reported by the handler below.
-            If String.IsNullOrEmpty(LevelsBox.Text) OrElse Not IsNumeric(LevelsBox.Text) OrElse CInt(LevelsBox.Text) < 0 Then
+            If String.IsNullOrEmpty(LevelsBox.Text) OrElse Not IsNumeric(LevelsBox.Text) OrElse CInt(LevelsBox.Text) < 1 Then
                     MessageBox.Show("Please enter a valid number of levels of sub directories to scan (must be above 0)", "Invalid Options Selected", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                     ' Leaving without setting DialogResult keeps the dialog open so the entry can
                     ' be corrected.

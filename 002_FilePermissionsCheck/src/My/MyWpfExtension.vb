@@ -67,11 +67,9 @@ Namespace My
             End Get
         End Property
         ''' <summary>
-        ''' From this attribute the compiler generates one property per Window subclass in the
-        ''' project, wiring each to Create__Instance__ and Dispose__Instance__ below, so adding or
-        ''' renaming a window changes the list.
+        ''' One property per Window class of the project, written out below and wired to
+        ''' Create__Instance__ and Dispose__Instance__, so adding or renaming a window changes the list.
         ''' </summary>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class MyWindows
 
