@@ -346,38 +346,40 @@ Public Class FilePermissionReporter
             FilePerm.AccessType = Perm.AccessControlType
             FilePerm.Inherited = Perm.IsInherited
             ' Maps the inheritance and propagation flags to the "Applies to" choices of the
-            ' Windows security dialog. Any other combination stays Unknown.
+            ' Windows security dialog. Any other combination stays Unknown. NoPropagateInherit
+            ' ("only within this container") still reaches the folder's own files, so it is ignored.
+            Dim Propagation As PropagationFlags = Perm.PropagationFlags And Not PropagationFlags.NoPropagateInherit
             If ((Perm.InheritanceFlags And InheritanceFlags.ContainerInherit) = InheritanceFlags.ContainerInherit) AndAlso
                             ((Perm.InheritanceFlags And InheritanceFlags.ObjectInherit) = InheritanceFlags.ObjectInherit) AndAlso
-                            Perm.PropagationFlags = PropagationFlags.None Then
+                            Propagation = PropagationFlags.None Then
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.ThisFolderSubFoldersAndFiles
 
             ElseIf Perm.InheritanceFlags = InheritanceFlags.ContainerInherit AndAlso
-                    Perm.PropagationFlags = PropagationFlags.None Then
+                    Propagation = PropagationFlags.None Then
                 'This folder and sub folders
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.ThisFolderAndSubFolders
 
             ElseIf Perm.InheritanceFlags = InheritanceFlags.None AndAlso
-                    Perm.PropagationFlags = PropagationFlags.None Then
+                    Propagation = PropagationFlags.None Then
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.ThisFolderOnly
 
             ElseIf Perm.InheritanceFlags = InheritanceFlags.ObjectInherit AndAlso
-                (Perm.PropagationFlags = PropagationFlags.None) Then
+                (Propagation = PropagationFlags.None) Then
 
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.ThisFolderAndFiles
 
             ElseIf ((Perm.InheritanceFlags And InheritanceFlags.ContainerInherit) = InheritanceFlags.ContainerInherit) AndAlso
                     ((Perm.InheritanceFlags And InheritanceFlags.ObjectInherit) = InheritanceFlags.ObjectInherit) AndAlso
-                    Perm.PropagationFlags = PropagationFlags.InheritOnly Then
+                    Propagation = PropagationFlags.InheritOnly Then
 
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.SubFoldersAndFilesOnly
 
             ElseIf Perm.InheritanceFlags = InheritanceFlags.ContainerInherit AndAlso
-                Perm.PropagationFlags = PropagationFlags.InheritOnly Then
+                Propagation = PropagationFlags.InheritOnly Then
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.SubFoldersOnly
 
             ElseIf Perm.InheritanceFlags = InheritanceFlags.ObjectInherit AndAlso
-                Perm.PropagationFlags = PropagationFlags.InheritOnly Then
+                Propagation = PropagationFlags.InheritOnly Then
                 FilePerm.AppliesTo = PermissionEntry.ApplyToOption.FilesOnly
             End If
 

@@ -18,7 +18,8 @@ Public Class Log
             ' Shared lock, so entries from different threads and reporters do not interleave.
             SyncLock (_Lock)
                 Dim TargetDir As String = System.IO.Path.GetDirectoryName(_LogPath)
-                If Not Directory.Exists(TargetDir) Then
+                ' A plain file name has no folder part and is written to the current folder.
+                If Not String.IsNullOrEmpty(TargetDir) AndAlso Not Directory.Exists(TargetDir) Then
                     Try
                         Directory.CreateDirectory(TargetDir)
                     Catch ex As Exception

@@ -52,4 +52,19 @@ Public Class LogTests
         Assert.StartsWith("Error writing to debug log file, target directory (" & Path.Combine(Blocker, "sub") & ")", ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub PlainFileNameIsWrittenToTheCurrentFolder()
+        Dim Previous = Directory.GetCurrentDirectory
+        Directory.SetCurrentDirectory(_Tree.Root)
+        Try
+            Log.LogPath = "debug.txt"
+            Log.DebugEnabled = True
+            Log.WriteDebugEntry("here")
+        Finally
+            Directory.SetCurrentDirectory(Previous)
+        End Try
+
+        Assert.EndsWith(vbTab & "here", File.ReadAllText(Path.Combine(_Tree.Root, "debug.txt")).TrimEnd)
+    End Sub
+
 End Class

@@ -117,4 +117,18 @@ Public Class ReporterTests
         Assert.Equal(0, CInt(FilePermissionReporter.MapGenericRightsToFileSystemRights(Security.AccessControl.FileSystemRights.FullControl)))
     End Sub
 
+    <Fact>
+    Public Sub NoPropagateFolderRuleStillAppliesToFiles()
+        ' The scan cannot read ACLs under Mono, so the folder list is built directly.
+        Dim Rules As New Security.AccessControl.AuthorizationRuleCollection
+        Rules.AddRule(New Security.AccessControl.FileSystemAccessRule(New Security.Principal.SecurityIdentifier("S-1-5-32-545"),
+            Security.AccessControl.FileSystemRights.Modify, Security.AccessControl.InheritanceFlags.ObjectInherit,
+            Security.AccessControl.PropagationFlags.NoPropagateInherit, Security.AccessControl.AccessControlType.Allow))
+        Dim GetUnique = GetType(FilePermissionReporter).GetMethod("GetUniquePermissions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
+        Dim Entries = CType(GetUnique.Invoke(_Reporter, {Rules, True}), List(Of PermissionEntry))
+
+        Assert.Equal(PermissionEntry.ApplyToOption.ThisFolderAndFiles, Assert.Single(Entries).AppliesTo)
+    End Sub
+
 End Class

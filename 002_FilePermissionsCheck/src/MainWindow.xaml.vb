@@ -568,9 +568,8 @@ Public Class MainWindow
             ' not empty an open export.
             ExportWin.Results = _Results.ToList
             ExportWin.Format = Format
-            ' The window receives this list itself, not a copy, and the next StartReport clears
-            ' and refills it.
-            ExportWin.Directories = _LastFolderPaths
+            ' A copy too, as the next StartReport clears and refills _LastFolderPaths.
+            ExportWin.Directories = _LastFolderPaths.ToList
             ExportWin.Show()
         End If
     End Sub

@@ -223,9 +223,14 @@ Namespace My
                     Else
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable()
                     End If
-                    ' The value is unused; only the key matters, as a marker for this thread.
+                    ' The value is unused; only the key matters, as a marker for this thread. It is
+                    ' removed once the constructor returns, so the window can be created again.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
