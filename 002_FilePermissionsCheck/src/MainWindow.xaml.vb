@@ -487,13 +487,13 @@ Public Class MainWindow
         Dim Dlg As New ManageDirectoriesDialog
         Dlg.SelectedPaths = _FolderPaths
         Dlg.LimitLevels = _SubLevelCount
-        Dlg.ExcudeSystem = ExcludeSystemChk.IsChecked
+        Dlg.ExcludeSystem = ExcludeSystemChk.IsChecked
         Dim Res As Boolean? = Dlg.ShowDialog
 
         ' The dialog's directory, level and exclude-system values are applied only when it returns
         ' True.
         If Res = True Then
-            ExcludeSystemChk.IsChecked = Dlg.ExcudeSystem
+            ExcludeSystemChk.IsChecked = Dlg.ExcludeSystem
             _SubLevelCount = Dlg.LimitLevels
             _FolderPaths.Clear()
             _FolderPaths.AddRange(Dlg.SelectedPaths)

@@ -9,8 +9,8 @@ Public Class ManageDirectoriesDialog
     ' paths to scan on return
     Public Property SelectedPaths As New List(Of String)
 
-    ' options returned - whether to exlude system files
-    Public Property ExcudeSystem As Boolean
+    ' options returned - whether to exclude system files
+    Public Property ExcludeSystem As Boolean
 
     ' how many directory levels to scan down into from base
     ' 0 = no limit
@@ -47,7 +47,7 @@ Public Class ManageDirectoriesDialog
         End If
 
         ' set system box to current selection
-        ExcludeSystemChk.IsChecked = ExcudeSystem
+        ExcludeSystemChk.IsChecked = ExcludeSystem
 
     End Sub
 
@@ -73,7 +73,7 @@ Public Class ManageDirectoriesDialog
 
 
             ' read back selected options and paths
-            ExcudeSystem = ExcludeSystemChk.IsChecked
+            ExcludeSystem = ExcludeSystemChk.IsChecked
             If LimitLevelsChk.IsChecked = True Then
                 LimitLevels = CInt(LevelsBox.Text)
             Else
