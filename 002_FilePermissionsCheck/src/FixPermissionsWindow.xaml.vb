@@ -49,7 +49,7 @@ Public Class FixPermissionsWindow
 
                 ' These keys must match the column Key values in the XAML. Any other column copies
                 ' nothing.
-                Select Case CType(ResultsGrid.ActiveCell.Column, Infragistics.Controls.Grids.ColumnBase).Key
+                Select Case ResultsGrid.ActiveCell.Column.Key
                     Case "TimeRaised"
                         CopyString = LogItem.TimeRaised.ToString
                     Case "Details"

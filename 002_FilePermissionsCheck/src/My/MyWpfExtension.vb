@@ -23,7 +23,7 @@ Namespace My
             Get
                 ' Throws InvalidCastException if the running WPF application is not this project's
                 ' Application class, and yields Nothing when no application object exists yet.
-                Return CType(CType(global.System.Windows.Application.Current,global.FilePermissionsCheck.Application),global.FilePermissionsCheck.Application)
+                Return CType(global.System.Windows.Application.Current, global.FilePermissionsCheck.Application)
             End Get
         End Property
 
