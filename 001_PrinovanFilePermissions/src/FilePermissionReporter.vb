@@ -225,7 +225,6 @@ Public Class FilePermissionReporter
                             End Try
                         End If
                         Dim FilePermissions As List(Of PermissionEntry) = GetUniquePermissions(FileSecurity.GetAccessRules(True, True, GetType(SecurityIdentifier)), False)
-                        StandardParentDirPermissionsMatch = True
                         Dim ParentReason As ResultReasonType = Nothing
                         ' The owner SID stands in for any Creator Owner entry during comparison.
                         Dim FileOwnerSid As String = FileSecurity.GetOwner(GetType(SecurityIdentifier)).Value
@@ -293,7 +292,6 @@ Public Class FilePermissionReporter
     Private Function CheckForMatchingPermissions(ByVal SourcePermissions As List(Of PermissionEntry),
                                                  ByVal TargetPermissions As List(Of PermissionEntry),
                                                  ByVal FileOwnerSid As String) As Boolean
-        Dim AllHaveMatchInFilePermissions As Boolean = True
         For Each Perm As PermissionEntry In SourcePermissions
             Dim PermissionMatch As Boolean = False
 
@@ -327,10 +325,7 @@ Public Class FilePermissionReporter
 
             'If hasn't failed at this point then all permissions on current item have a match permission on the comparison item
         Next
-        If AllHaveMatchInFilePermissions Then
-            Return True
-        End If
-        Return False
+        Return True
     End Function
 
     ''' <summary>

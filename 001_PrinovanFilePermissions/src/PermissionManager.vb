@@ -26,7 +26,7 @@ Public Class PermissionManager
                     DeleteCount += 1
                 End If
             Next
-            Log.WriteDebugEntry("Removed " & DeleteCount & " " & "entries from ACL as they were not inherited")
+            Log.WriteDebugEntry("Removed " & DeleteCount & " entries from ACL as they were not inherited")
         End If
         Log.WriteDebugEntry("Applying updated permissions to file...")
         ' Nothing reaches the file before this call, so an earlier exception leaves it unchanged.
