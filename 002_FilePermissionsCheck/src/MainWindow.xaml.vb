@@ -552,11 +552,11 @@ Public Class MainWindow
     End Sub
 
     Private Sub ExportCsvBtn_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles ExportCsvBtn.Click
-        ExportResults(Exporter.ExportFormat.Csv)
+        ExportResults(Exporter.ExportFormat.CSV)
     End Sub
 
     Private Sub ExportHtmlBtn_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles ExportHtmlBtn.Click
-        ExportResults(Exporter.ExportFormat.Html)
+        ExportResults(Exporter.ExportFormat.HTML)
     End Sub
 
     Private Sub ExportResults(ByVal Format As Exporter.ExportFormat)
@@ -579,7 +579,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub ExportRightClickItem_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles ExportRightClickItem.Click
-        ExportResults(Exporter.ExportFormat.Csv)
+        ExportResults(Exporter.ExportFormat.CSV)
     End Sub
 
     Private Sub FixPermissionsRightClickItem_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles FixPermissionsRightClickItem.Click

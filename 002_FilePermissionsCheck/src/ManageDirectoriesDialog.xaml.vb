@@ -100,7 +100,7 @@ Public Class ManageDirectoriesDialog
     End Sub
 
 
-    ' add a directory path with retrospective add dialog
+    ' add a directory path with the Add Directory dialog
     Private Sub AddBtn_Click(sender As Object, e As RoutedEventArgs) Handles AddBtn.Click
 
        Dim selector As New AddDirectoryDialog
